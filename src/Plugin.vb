@@ -9,7 +9,7 @@ Imports System.Globalization
 Public Class Plugin
     Dim bOk As Boolean
 
-    Const APPCALLPARAM_SUPPLIERID = 6
+    Friend Const APPCALLPARAM_SUPPLIERID = 6
     Const OBJLIST_ALLHEADINGS = 0       'Objects with their subheadings will be listed in the list
     Const FACTORIZED = 0
     Const OBJINFO_SUPPLIERID = 63

@@ -1,6 +1,7 @@
 Friend Module ProcessHandleFunction
     Dim k1 As Integer
     Dim Children As String
+    Private Declare Auto Function GetWindowText Lib "user32" (ByVal hWnd As Integer, ByVal lpString As System.Text.StringBuilder, ByVal nMaxCount As Integer) As Integer
     Public Function EnumChild2(ByVal hWnd As Integer, ByVal lParam As Integer) As Boolean
         'Takes the handle of a child window
         Children = hWnd.ToString

@@ -6,6 +6,13 @@ Imports System.Drawing
 Partial Module UsefulFunctions
 
 #Region "Declarations"
+    ''' <summary>
+    ''' Type of the value that SetCallParamsInfo hands back to the host.
+    ''' </summary>
+    Public Enum InfoType
+        Type_String
+    End Enum
+
     Private Const VIEWMODE_TOP As Integer = 0
     Private Const VIEWMODE_VECTELEVATION As Integer = 1
     Private Const VIEWMODE_VECTREALELEVATION As Integer = 2
@@ -255,6 +262,147 @@ Partial Module UsefulFunctions
         sDrawOLT2D = oScene.SceneGetInfo(iSessionId, SCNINFO_DRAWING_OUTLINE_THICKNESS_2D)
         sDrawOLTEL = oScene.SceneGetInfo(iSessionId, SCNINFO_DRAWING_OUTLINE_THICKNESS_ELEVATION)
         sDrawOLT3D = oScene.SceneGetInfo(iSessionId, SCNINFO_DRAWING_OUTLINE_THICKNESS_3D)
+    End Sub
+#End Region
+
+#Region "RestoreViewAndSelBeforeValue"
+    ''' <summary>
+    ''' Puts back what GetViewAndSelBeforeChange saved, once the last export is done.
+    ''' </summary>
+    Public Sub RestoreViewAndSelBeforeValue(ByVal iSessionId As Integer, ByVal oAppli As Object, ByVal oScene As Object)
+        bOk = oScene.ViewSetMode(iSessionId, iViewBefModif)
+
+        bOk = oScene.SceneSetInfo(iSessionId, sDrawValue1, SCNINFO_DRAWING_SURFACE_2D)
+        bOk = oScene.SceneSetInfo(iSessionId, sDrawValue2, SCNINFO_DRAWING_OUTLINE_2D)
+
+        bOk = oScene.ViewSetObserverHAngle(iSessionId, iViewObsHA)
+        bOk = oScene.ViewSetObserverVAngle(iSessionId, iViewObsVA)
+        bOk = oScene.ViewSetObserverX(iSessionId, iViewObsX)
+        bOk = oScene.ViewSetObserverY(iSessionId, iViewObsY)
+        bOk = oScene.ViewSetObserverZ(iSessionId, iViewObsZ)
+        bOk = oScene.SelectionSetList(iSessionId, sSelectObjList)
+        bOk = oScene.SceneSetActiveObjectId(iSessionId, iActiveObj)
+
+        bOk = oScene.SceneSetInfo(iSessionId, sMark, SCNINFO_MARKING_TYPE)
+        bOk = oScene.SceneSetInfo(iSessionId, sDrawOLT2D, SCNINFO_DRAWING_OUTLINE_THICKNESS_2D)
+        bOk = oScene.SceneSetInfo(iSessionId, sDrawOLTEL, SCNINFO_DRAWING_OUTLINE_THICKNESS_ELEVATION)
+        bOk = oScene.SceneSetInfo(iSessionId, sDrawOLT3D, SCNINFO_DRAWING_OUTLINE_THICKNESS_3D)
+
+        bOk = oScene.ViewRefresh(iSessionId)
+    End Sub
+#End Region
+
+#Region "Export views"
+    Public Sub ExportViewPlan(ByVal iSessionId As Integer, ByVal oAppli As Object, ByVal oScene As Object, ByVal iNbObjects As Integer)
+        bOk = oScene.ViewSetMode(iSessionId, VIEWMODE_TOP)
+        bOk = oScene.SceneSetInfo(iSessionId, "1", SCNINFO_DRAWING_SURFACE_2D)
+        bOk = oScene.SceneSetInfo(iSessionId, "1", SCNINFO_DRAWING_OUTLINE_2D)
+        bOk = oScene.ZoomAdjusted(iSessionId)
+        bOk = oScene.FileExportImage(iSessionId, sELBELIAPath & sViewPlan & sExt, iXRes, iYRes, sBackGroungColor, bTransparent, iJPEGQuality, iAntiAliasing2D)
+
+        GsNamePlan = NameInUserLanguage("Plan", "Planta", "Plan", "Grundriss")
+    End Sub
+
+    Public Sub ExportViewPers(ByVal iSessionId As Integer, ByVal oAppli As Object, ByVal oScene As Object)
+        bOk = oScene.ViewSetMode(iSessionId, VIEWMODE_VECTREAL)
+        bOk = oScene.ZoomAdjusted(iSessionId)
+        bOk = oScene.FileExportImage(iSessionId, sELBELIAPath & sViewPers & "1" & sExt, iXRes, iYRes, sBackGroungColor, bTransparent, iJPEGQuality, iAntiAliasing3D)
+
+        GsNamePers1 = NameInUserLanguage("Perspective", "Perspectiva", "Perspective", "Perspektive")
+    End Sub
+
+    ''' <summary>
+    ''' Selects the worktops alone and exports them from the top; a scene without worktops gets no
+    ''' image and no name.
+    ''' </summary>
+    Public Sub ExportViewWorkTop(ByVal iSessionId As Integer, ByVal oAppli As Object, ByVal oScene As Object, ByVal iNbObjects As Integer)
+        Dim iId As Integer
+        Dim sType As String
+        Dim iNbWorkTops As Integer = 0
+
+        GsNameWorkTop = ""
+
+        For iLoop As Integer = 1 To iNbObjects
+            iId = oScene.SceneGetObjectId(iSessionId, iLoop)
+            sType = oScene.ObjectGetInfo(iSessionId, iId, OBJINFO_TYPE)
+            If sType = CStr(OBJTYPE_PLAN) Or sType = CStr(OBJTYPE_PLANARTICLE) Then
+                ' 0 replaces the selection with the first worktop, 1 adds the next ones to it.
+                oScene.ObjectSelect(iSessionId, iId, If(iNbWorkTops = 0, 0, 1))
+                iNbWorkTops += 1
+            End If
+        Next
+
+        If iNbWorkTops = 0 Then Exit Sub
+
+        bOk = oScene.ViewSetMode(iSessionId, VIEWMODE_TOP)
+        bOk = oScene.ZoomAdjusted(iSessionId)
+        bOk = oScene.FileExportImage(iSessionId, sELBELIAPath & sViewWtop & sExt, iXRes, iYRes, sBackGroungColor, bTransparent, iJPEGQuality, iAntiAliasing2D)
+
+        GsNameWorkTop = NameInUserLanguage("Plan de travail", "Encimera", "Worktop", "Arbeitsplatte")
+    End Sub
+
+    ''' <summary>
+    ''' Picks the name for GLanguage as ExportViewElev does; an unknown language gets English.
+    ''' </summary>
+    Private Function NameInUserLanguage(ByVal sFRA As String, ByVal sESP As String, ByVal sENG As String, ByVal sDEU As String) As String
+        Select Case GLanguage
+            Case "FRA"
+                Return sFRA
+            Case "ESP"
+                Return sESP
+            Case "DEU"
+                Return sDEU
+            Case Else
+                Return sENG
+        End Select
+    End Function
+
+    ''' <summary>
+    ''' Deletes every object whose id was not in the scene before the exports: the dimensions
+    ''' that SelectionDimension added.
+    ''' </summary>
+    Public Sub DelNewObjInScn(ByVal iSessionId As Integer, ByVal oAppli As Object, ByVal oScene As Object, ByVal sListObjectId As List(Of String), ByVal sObjTitle As String)
+        Dim iNewIds As New List(Of Integer)
+        Dim iId As Integer
+
+        For iLoop As Integer = 1 To oScene.SceneGetObjectsNb(iSessionId)
+            iId = oScene.SceneGetObjectId(iSessionId, iLoop)
+            If sListObjectId.Contains(CStr(iId)) = False Then iNewIds.Add(iId)
+        Next
+
+        For Each iId In iNewIds
+            bOk = oScene.ObjectDelete(iSessionId, iId)
+        Next
+    End Sub
+#End Region
+
+#Region "Word, folder and supplier"
+    ''' <summary>
+    ''' True when no more than one Word runs; with one, GhInstanceWord takes its main window.
+    ''' </summary>
+    Public Function OnlyOneWordIsOpen() As Boolean
+        Dim oWords() As Process = Process.GetProcessesByName("WINWORD")
+
+        If oWords.Length > 1 Then
+            MsgBox("Un seul Word doit être ouvert pour générer les images de la commande." & vbCrLf & "Fermez les autres Word et recommencez.", MsgBoxStyle.Exclamation, "Information")
+            Return False
+        End If
+
+        If oWords.Length = 1 Then GhInstanceWord = oWords(0).MainWindowHandle.ToInt64
+        Return True
+    End Function
+
+    Public Sub DelDirectoryELBELIA()
+        If System.IO.Directory.Exists(sELBELIAPath) = True Then
+            System.IO.Directory.Delete(sELBELIAPath, True)
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Keeps the supplier that the host hands this call, for SetListEdiRefSym.
+    ''' </summary>
+    Public Sub GetSupplierIdent(ByVal iSessionId As Integer, ByVal oAppli As Object, ByVal oScene As Object)
+        GsSupplierId = oAppli.GetCallParamsInfo(iSessionId, Plugin.APPCALLPARAM_SUPPLIERID)
     End Sub
 #End Region
 
