@@ -212,8 +212,7 @@ Namespace KDSDK
         End Function
 
         Public Function ViewSetMode(ByVal iSession As Integer, ByVal iMode As Integer) As Boolean
-            View("mode") = CStr(iMode)
-            Return True
+            Return SetView("mode", iMode)
         End Function
 
         Public Function ViewGetObserverHAngle(ByVal iSession As Integer) As Double
@@ -237,27 +236,27 @@ Namespace KDSDK
         End Function
 
         Public Function ViewSetObserverHAngle(ByVal iSession As Integer, ByVal dValue As Double) As Boolean
-            View("hangle") = CStr(dValue)
-            Return True
+            Return SetView("hangle", dValue)
         End Function
 
         Public Function ViewSetObserverVAngle(ByVal iSession As Integer, ByVal dValue As Double) As Boolean
-            View("vangle") = CStr(dValue)
-            Return True
+            Return SetView("vangle", dValue)
         End Function
 
         Public Function ViewSetObserverX(ByVal iSession As Integer, ByVal dValue As Double) As Boolean
-            View("x") = CStr(dValue)
-            Return True
+            Return SetView("x", dValue)
         End Function
 
         Public Function ViewSetObserverY(ByVal iSession As Integer, ByVal dValue As Double) As Boolean
-            View("y") = CStr(dValue)
-            Return True
+            Return SetView("y", dValue)
         End Function
 
         Public Function ViewSetObserverZ(ByVal iSession As Integer, ByVal dValue As Double) As Boolean
-            View("z") = CStr(dValue)
+            Return SetView("z", dValue)
+        End Function
+
+        Private Function SetView(ByVal sName As String, ByVal oValue As Object) As Boolean
+            View(sName) = CStr(oValue)
             Return True
         End Function
 
@@ -273,13 +272,11 @@ Namespace KDSDK
         End Function
 
         Public Function SelectionSetList(ByVal iSession As Integer, ByVal sList As String) As Boolean
-            View("selection") = sList
-            Return True
+            Return SetView("selection", sList)
         End Function
 
         Public Function EditSelectAll(ByVal iSession As Integer) As Boolean
-            View("selection") = String.Join(",", Objects.Select(Function(o) o.Id))
-            Return True
+            Return SetView("selection", String.Join(",", Objects.Select(Function(o) o.Id)))
         End Function
 
         Public Function SceneGetActiveObjectId(ByVal iSession As Integer) As Integer
@@ -287,8 +284,7 @@ Namespace KDSDK
         End Function
 
         Public Function SceneSetActiveObjectId(ByVal iSession As Integer, ByVal iId As Integer) As Boolean
-            View("active") = CStr(iId)
-            Return True
+            Return SetView("active", iId)
         End Function
 
         ' Adds one new linear dimension object (type 9) at the end of the scene.
