@@ -40,9 +40,9 @@ Partial Module UsefulFunctions
                     '-------------------------- filling of module level variables
                     Select Case sList
                         Case "Ref"
-                            GsListOfCodeRef = GsListOfCodeRef & vbNewLine & sCodeEdi                '------------------------- writes to red list
+                            GsListOfCodeRef = GsListOfCodeRef & vbNewLine & sCodeRef                '------------------------- writes to red list
                         Case "Edi"
-                            GsListOfCodeEdi = GsListOfCodeEdi & vbNewLine & sCodeRef                '--------------------------Writes to blue list
+                            GsListOfCodeEdi = GsListOfCodeEdi & vbNewLine & sCodeEdi                '--------------------------Writes to blue list
                         Case "Sym"
                             ' A space keeps the entry from being a blank line.
                             If sCodeObj = "" Then

@@ -96,7 +96,8 @@ Public Class OrdersTests
         ' Left out: another supplier (13), not to be ordered (14), no catalogue reference (15).
         ' Object 12 has no handing: a blank line.
         Assert.Equal(vbNewLine & "D" & vbNewLine & "G" & vbNewLine & " ", Answer("SetAllSymRef"))
-        Assert.Equal(vbNewLine & "C30D" & vbNewLine & "C60G" & vbNewLine & "EV80", Answer("SetAllCodeRef"))
-        Assert.Equal(vbNewLine & "B30" & vbNewLine & "B60" & vbNewLine & "SB80", Answer("SetAllCodeEdi"))
+        ' The "Réf." list holds the catalogue references, the "Abr." list the codes.
+        Assert.Equal(vbNewLine & "B30" & vbNewLine & "B60" & vbNewLine & "SB80", Answer("SetAllCodeRef"))
+        Assert.Equal(vbNewLine & "C30D" & vbNewLine & "C60G" & vbNewLine & "EV80", Answer("SetAllCodeEdi"))
     End Sub
 End Class

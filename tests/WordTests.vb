@@ -63,6 +63,6 @@ Public Class WordTests
                       "Word : Not Found : Cannot create ActiveX component.", "Cancel : To find : Word",
                       ">----- : ----- : -----<"}, sLines)
         Assert.Equal({"", "", ""}, {GlobalsVariables.GsListOfSymRef & "", GlobalsVariables.GsListOfCodeRef & "", GlobalsVariables.GsListOfCodeEdi & ""})
-        Assert.Equal(vbNewLine & "C30D" & vbNewLine & "C60G" & vbNewLine & "EV80", Answer("SetAllCodeRef"))
+        Assert.Equal(vbNewLine & "B30" & vbNewLine & "B60" & vbNewLine & "SB80", Answer("SetAllCodeRef"))
     End Sub
 End Class
