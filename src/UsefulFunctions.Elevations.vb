@@ -74,13 +74,13 @@ Partial Module UsefulFunctions
             ' Off, the Integer is stored as text.
             sListNewObjectId.Add(iId)
 
-            sCatalogueParent = oScene.ObjectGetInfo(iSessionId, iId, 1)
-            sChapitre = oScene.ObjectGetInfo(iSessionId, iId, 3)
-            sNomParent = oScene.ObjectGetInfo(iSessionId, iId, 5)
-            sReference = oScene.ObjectGetInfo(iSessionId, iId, 7)
+            sCatalogueParent = oScene.ObjectGetInfo(iSessionId, iId, OBJINFO_CATALOGNAME)
+            sChapitre = oScene.ObjectGetInfo(iSessionId, iId, OBJINFO_SECTIONNAME)
+            sNomParent = oScene.ObjectGetInfo(iSessionId, iId, OBJINFO_NAME)
+            sReference = oScene.ObjectGetInfo(iSessionId, iId, OBJINFO_KEYREF)
             sId2 = oScene.ObjectGetInfo(iSessionId, iId, OBJINFO_ID)
             sType = oScene.ObjectGetInfo(iSessionId, iId, OBJINFO_TYPE)
-            sCalque = oScene.ObjectGetInfo(iSessionId, iId, 42)
+            sCalque = oScene.ObjectGetInfo(iSessionId, iId, OBJINFO_LAYER)
 
             ' Builds a " | "-separated list of names, for example "A | B | ". It ends with a
             ' trailing separator.
@@ -88,7 +88,7 @@ Partial Module UsefulFunctions
 
             ' This test must match the same set of types in all three passes. Otherwise a setting
             ' is hidden but never saved or restored.
-            If sType = CStr(9) Or sType = CStr(OBJTYPE_ANGULARDIMENSION) Or sType = CStr(OBJTYPE_RADIUSDIMENSION) Then
+            If sType = CStr(OBJTYPE_LINEARDIMENSION) Or sType = CStr(OBJTYPE_ANGULARDIMENSION) Or sType = CStr(OBJTYPE_RADIUSDIMENSION) Then
                 ' Keyed by object id so the restore pass can find the original value.
                 sExtLinesBef(iId) = oScene.ObjectGetInfo(iSessionId, iId, OBJINFO_HASEXTENSIONLINES)
                 sListNewElevCote.Add("CoteBeforeELEV : " & sType & " : " & iId & " : " & sExtLinesBef(iId))
@@ -146,7 +146,7 @@ Partial Module UsefulFunctions
 
                 iCode = oScene.ObjectSelect(iSessionId, iWallId, 0)
 
-                bOk = oScene.ViewSetMode(iSessionId, 1)
+                bOk = oScene.ViewSetMode(iSessionId, VIEWMODE_VECTELEVATION)
 
                 bOk = oScene.ViewRefresh(iSessionId)
                 bOk = oScene.ZoomAdjusted(iSessionId)
@@ -164,7 +164,7 @@ Partial Module UsefulFunctions
 
                     sObjectType = oScene.ObjectGetInfo(iSessionId, sId, OBJINFO_TYPE)
 
-                    If sObjectType = CStr(9) Or sObjectType = CStr(OBJTYPE_ANGULARDIMENSION) Or sObjectType = CStr(OBJTYPE_RADIUSDIMENSION) Then
+                    If sObjectType = CStr(OBJTYPE_LINEARDIMENSION) Or sObjectType = CStr(OBJTYPE_ANGULARDIMENSION) Or sObjectType = CStr(OBJTYPE_RADIUSDIMENSION) Then
                         bOk = oScene.ObjectSetInfo(iSessionId, sId, "0", OBJINFO_HASEXTENSIONLINES)
                         sExtLinesAft(sId) = oScene.ObjectGetInfo(iSessionId, sId, OBJINFO_HASEXTENSIONLINES)
                         sListNewElevCote.Add("CoteAfterElev : " & sObjectType & " : " & sId & " : " & sExtLinesAft(sId))
@@ -245,7 +245,7 @@ Partial Module UsefulFunctions
 
             sObjectType = oScene.ObjectGetInfo(iSessionId, iTempId, OBJINFO_TYPE)
 
-            If sObjectType = CStr(9) Or sObjectType = CStr(OBJTYPE_ANGULARDIMENSION) Or sObjectType = CStr(OBJTYPE_RADIUSDIMENSION) Then
+            If sObjectType = CStr(OBJTYPE_LINEARDIMENSION) Or sObjectType = CStr(OBJTYPE_ANGULARDIMENSION) Or sObjectType = CStr(OBJTYPE_RADIUSDIMENSION) Then
 
                 ' If the saved value cannot be read or applied, the lines are set to "0" instead
                 ' of stopping the restore.
