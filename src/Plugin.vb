@@ -59,14 +59,14 @@ Public Class Plugin
 
     ''' <summary>
     ''' Host hook that runs before orders are generated. It counts the scene's groups and any
-    ''' objects not inside a group, then passes that count to Main as pls.
+    ''' objects not inside a group, then passes that count to Main as iNbObjects.
     ''' </summary>
     Public Function OnFileGenerateOrdersBefore(ByVal iCallParamsBlock As Integer) As Boolean
 
         Dim Appli As Object
         Dim Scene As Object
         Dim nSession As Integer
-        Dim pls As Integer
+        Dim iNbObjects As Integer
 
 
         ' TOOLS 
@@ -80,13 +80,13 @@ Public Class Plugin
 
             'Return the number of groups and objects non contained into a group in the scene.
 
-            pls = Scene.SceneGetObjectsNb(nSession)
+            iNbObjects = Scene.SceneGetObjectsNb(nSession)
 
             'get informations about kitchen layout
             '99-9999
             If GlobalsVariables.GbDebugObjectNb = True Then
                 ' Shown only when GbDebugObjectNb is True, so normal runs are not interrupted.
-                MsgBox("Nombre d’objets dans la scène : " & pls)
+                MsgBox("Nombre d’objets dans la scène : " & iNbObjects)
             End If
 
 
@@ -98,9 +98,9 @@ Public Class Plugin
             ' without it, and the session is still ended.
             If UsefulFunctions.OnlyOneWordIsOpen = True Then
 
-                ' pls is the top-level count from SceneGetObjectsNb, so objects inside groups are
-                ' not counted on their own.
-                UsefulFunctions.Main(nSession, Appli, Scene, pls)
+                ' iNbObjects is the top-level count from SceneGetObjectsNb, so objects inside groups
+                ' are not counted on their own.
+                UsefulFunctions.Main(nSession, Appli, Scene, iNbObjects)
 
             End If
 

@@ -27,7 +27,7 @@ Partial Module UsefulFunctions
 
         'Déclaration de variables
         Dim l As Integer
-        Dim sId As Integer
+        Dim iObjectId As Integer
         Dim sCatalogueParent As String
         Dim sNomParent As String
         Dim sReference As String
@@ -160,14 +160,14 @@ Partial Module UsefulFunctions
                 For i As Integer = 1 To iNbObjects
 
                     'récupération de l'id de l'objet dans ELBELIA
-                    sId = oScene.SceneGetObjectId(iSessionId, i)
+                    iObjectId = oScene.SceneGetObjectId(iSessionId, i)
 
-                    sObjectType = oScene.ObjectGetInfo(iSessionId, sId, OBJINFO_TYPE)
+                    sObjectType = oScene.ObjectGetInfo(iSessionId, iObjectId, OBJINFO_TYPE)
 
                     If sObjectType = CStr(OBJTYPE_LINEARDIMENSION) Or sObjectType = CStr(OBJTYPE_ANGULARDIMENSION) Or sObjectType = CStr(OBJTYPE_RADIUSDIMENSION) Then
-                        bOk = oScene.ObjectSetInfo(iSessionId, sId, "0", OBJINFO_HASEXTENSIONLINES)
-                        sExtLinesAft(sId) = oScene.ObjectGetInfo(iSessionId, sId, OBJINFO_HASEXTENSIONLINES)
-                        sListNewElevCote.Add("CoteAfterElev : " & sObjectType & " : " & sId & " : " & sExtLinesAft(sId))
+                        bOk = oScene.ObjectSetInfo(iSessionId, iObjectId, "0", OBJINFO_HASEXTENSIONLINES)
+                        sExtLinesAft(iObjectId) = oScene.ObjectGetInfo(iSessionId, iObjectId, OBJINFO_HASEXTENSIONLINES)
+                        sListNewElevCote.Add("CoteAfterElev : " & sObjectType & " : " & iObjectId & " : " & sExtLinesAft(iObjectId))
                     End If
 
                 Next i
