@@ -37,7 +37,7 @@ Public Class Plugin
 
 
         'Default value is current OS language
-        GlobalsVariables.GLanguage = CultureInfo.CurrentCulture.ThreeLetterWindowsLanguageName.ToString
+        GlobalsVariables.GLanguage = CultureInfo.CurrentCulture.ThreeLetterWindowsLanguageName
 
         'GET THE USER SELECTED LANGUAGE (3 letters)
         If nSession <> 0 Then

@@ -217,13 +217,10 @@ Partial Module UsefulFunctions
 #Region "Get Time of Last Update"
     Public Sub GetSupplierInfo(ByVal iSessionId As Integer, ByVal oAppli As Object, ByVal oScene As Object, ByVal iNbObjects As Integer)
 
-        Dim iTemp1 As Integer = 1
         Dim sYear As String
         Dim sMonth As String
         Dim sDay As String
-        Dim sPath As String = ""
 
-        Dim iTemps As Integer = 0
         ' Cleared on every run so no value is carried over from an earlier scene.
         GsSupplierId = ""
 
