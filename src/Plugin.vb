@@ -259,7 +259,7 @@ Retry:
         bOk = Appli.SetCallParamsInfo(nSession, GlobalsVariables.GsUpDate, UsefulFunctions.InfoType.Type_String) '99-9999
 
         ' 9) Finir la session
-        ' 9-1) Pour d?sallouer la m?moire en fin de session
+        ' 9-1) Pour désallouer la mémoire en fin de session
         bOk = Appli.EndSession(nSession)
 
         Appli = Nothing
@@ -321,7 +321,7 @@ Retry:
         bOk = Appli.SetCallParamsInfo(nSession, GlobalsVariables.GsNamePers1, UsefulFunctions.InfoType.Type_String) '99-9999
 
         ' 9) Finir la session
-        ' 9-1) Pour d?sallouer la m?moire en fin de session
+        ' 9-1) Pour désallouer la mémoire en fin de session
         bOk = Appli.EndSession(nSession)
 
         Appli = Nothing
@@ -679,7 +679,7 @@ Retry:
         bOk = Appli.SetCallParamsInfo(nSession, "Réf.", UsefulFunctions.InfoType.Type_String) '99-9999
 
         ' 9) Finir la session
-        ' 9-1) Pour d?sallouer la m?moire en fin de session
+        ' 9-1) Pour désallouer la mémoire en fin de session
         bOk = Appli.EndSession(nSession)
 
         Appli = Nothing
@@ -712,7 +712,7 @@ Retry:
         bOk = Appli.SetCallParamsInfo(nSession, GlobalsVariables.GsListOfCodeRef, UsefulFunctions.InfoType.Type_String) '99-9999
 
         ' 9) Finir la session
-        ' 9-1) Pour d?sallouer la m?moire en fin de session
+        ' 9-1) Pour désallouer la mémoire en fin de session
         bOk = Appli.EndSession(nSession)
 
         Appli = Nothing
@@ -745,7 +745,7 @@ Retry:
         bOk = Appli.SetCallParamsInfo(nSession, "Abr.", UsefulFunctions.InfoType.Type_String) '99-9999
 
         ' 9) Finir la session
-        ' 9-1) Pour d?sallouer la m?moire en fin de session
+        ' 9-1) Pour désallouer la mémoire en fin de session
         bOk = Appli.EndSession(nSession)
 
         Appli = Nothing
@@ -777,7 +777,7 @@ Retry:
         bOk = Appli.SetCallParamsInfo(nSession, GlobalsVariables.GsListOfCodeEdi, UsefulFunctions.InfoType.Type_String) '99-9999
 
         ' 9) Finir la session
-        ' 9-1) Pour d?sallouer la m?moire en fin de session
+        ' 9-1) Pour désallouer la mémoire en fin de session
         bOk = Appli.EndSession(nSession)
 
         Appli = Nothing
@@ -809,7 +809,7 @@ Retry:
         bOk = Appli.SetCallParamsInfo(nSession, GlobalsVariables.GsListOfSymRef, UsefulFunctions.InfoType.Type_String) '99-9999
 
         ' 9) Finir la session
-        ' 9-1) Pour d?sallouer la m?moire en fin de session
+        ' 9-1) Pour désallouer la mémoire en fin de session
         bOk = Appli.EndSession(nSession)
 
         Appli = Nothing
